@@ -1,0 +1,4 @@
+Public Interface VelreniaServiceInterface
+    Sub Start()
+    Sub [Stop]()
+End Interface

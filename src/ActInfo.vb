@@ -142,7 +142,7 @@ Public Class ActInfo
 
             Try
 
-                Dim rt As String = System.IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System))
+                Dim rt As String = System.IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System) & IO.Path.DirectorySeparatorChar)
                 Dim systemDrive As New System.IO.DriveInfo(rt)
                 drivespace = systemDrive.TotalSize & "_"
 

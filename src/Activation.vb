@@ -412,7 +412,7 @@ Public Class Activation
 
     End Sub
     Private Shared Function getAESKey(ByVal IVFlag As Boolean) As Byte()
-        Dim AESKeySource As String = DriveID.getDriveSerial(IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System)))
+        Dim AESKeySource As String = DriveID.getDriveSerial(IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System) & IO.Path.DirectorySeparatorChar))
         AESKeySource &= ActivationInfo.WindowsProductID
         AESKeySource &= "!CoreClasses is the session state library String" & productName & "Used to Encrypt/Decript KeyFile"
 
@@ -424,7 +424,7 @@ Public Class Activation
         End If
     End Function
     Private Shared Function getAESKeyDesktop(ByVal IVFlag As Boolean) As Byte()
-        Dim AESKeySource As String = DriveID.getDriveSerial(IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System)))
+        Dim AESKeySource As String = DriveID.getDriveSerial(IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System) & IO.Path.DirectorySeparatorChar))
         AESKeySource &= Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         AESKeySource &= "!CoreClasses is the session state library String" & productName & "Used to Encrypt/Decript KeyFile"
 

@@ -13,7 +13,7 @@ Partial Class KeyDebugForm
             End If
         End If
 
-        md5FileName = DateAndTime.Now.DayOfYear & DriveID.getDriveSerial(System.IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System)))
+        md5FileName = DateAndTime.Now.DayOfYear & DriveID.getDriveSerial(System.IO.Path.GetPathRoot(Environment.GetFolderPath(Environment.SpecialFolder.System) & IO.Path.DirectorySeparatorChar))
 
         If md5FileName.Length > 7 Then
             md5FileName = md5FileName.Substring(0, 7)

@@ -95,7 +95,7 @@ Public Class KeyFileType
 		Dim changed As Boolean = False
 		Dim expectedCode As String
 		For Each x As String In _macAddresses
-			For Each y As String In ActivationInfo.mac
+			For Each y As String In ActivationInfo.MacAddresses
 				If x = y Then
 					changed = True
 					Exit For

@@ -46,8 +46,8 @@ Module QuizHelpers
                     Q(lNdx).timesWrong = ExtractBetween(NextS, "<tw>", "</tw>", lLastTag, lLastTag + lStopAt)
                     lOut = lLastTag
                     Dim ipDis As Long
-                    Dim ip As Long = InStr(lLastTag, NextS, StringTable.de(9488160))
-                    ipDis = InStr(lLastTag, NextS, "<d>")
+                    Dim ip As Long = InStr(CInt(lLastTag), NextS, StringTable.de(9488160))
+                    ipDis = InStr(CInt(lLastTag), NextS, "<d>")
                     ' With no "<d>" left, InStr gives 0, which is below any found ip. The "<d>"
                     ' prefix is then all that is stored, and the next line clears it.
                     If ipDis < ip Then

@@ -26,7 +26,7 @@ Friend NotInheritable Class ServerConnector
         Dim res As Net.Sockets.NetworkStream = Nothing
         Try
             For Each ci As ConnectionInfo In serverList
-                res = ConnectionHelper.eb(ci, False)
+                res = ConnectionHelper.makeConnection(ci, False)
                 If res IsNot Nothing Then
 
                     Exit For
@@ -54,8 +54,8 @@ Friend NotInheritable Class ServerConnector
 
 
 
-            ConnectionHelper.ed(PublicKey, StringTable.de(9476446) & str, nstr)
-            Dim received As String = System.Text.Encoding.ASCII.GetString(ConnectionHelper.eg(PublicKey, nstr))
+            JC.Online.sendText(StringTable.de(9476446) & str, nstr, PublicKey)
+            Dim received As String = System.Text.Encoding.ASCII.GetString(JC.Online.receiveBytes(nstr, PublicKey))
             If RegBox.ProgressBar1.Value < RegBox.ProgressBar1.Maximum Then RegBox.ProgressBar1.Value += 1
             result = Activation.getAction(received)
 

@@ -55,8 +55,8 @@ Public Class clsLanguage
                     translationMatrix(questionCounter).timesWrong = _
                     CShort(extractText(fileAsAString, "<timeswrong>", "</timeswrong>", startPos, startPos + 0))
                     lastEndPos = startPos
-                    Dim atB As Long = InStr(startPos, fileAsAString, "<n>")
-                    Dim atD As Long = InStr(startPos, fileAsAString, "<d>")
+                    Dim atB As Long = InStr(CInt(startPos), fileAsAString, "<n>")
+                    Dim atD As Long = InStr(CInt(startPos), fileAsAString, "<d>")
                     ' When no further <d> exists, InStr gives 0, which is below atB, so extraction
                     ' still runs and yields just "<d>". The check below clears that. If no <n>
                     ' follows, atB is 0 and the last entry's distractors are not read.

@@ -246,7 +246,7 @@ Public Class clsNetClient
             End While
 
             Dim maxHeaderLength As Integer = Integer.MaxValue.ToString().Length + formatTerminator.Length
-            While (Not OBVATO.Data.endsWith(retVal, formatTerminator))
+            While (Not JC.Data.endsWith(retVal, formatTerminator))
                 If retVal.Length >= maxHeaderLength Then
                     Return Nothing
                 End If

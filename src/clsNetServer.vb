@@ -181,7 +181,7 @@ Public Class clsNetServer
 
 
             Dim maxHeaderLength As Integer = Integer.MaxValue.ToString().Length + formatTerminator.Length
-            While (Not OBVATO.Data.endsWith(retVal, formatTerminator))
+            While (Not JC.Data.endsWith(retVal, formatTerminator))
                 If retVal.Length >= maxHeaderLength Then
                     Return Nothing
                 End If

@@ -315,55 +315,55 @@ Partial Class frmRegister
 		Me.cboCountry.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
 		Me.cboCountry.FormattingEnabled = True
 		Me.cboCountry.Items.AddRange(New Object() {
-			StringLookup.de(9500024), StringLookup.de(9499980), StringLookup.de(9499999), StringLookup.de(9500077), StringLookup.de(9500041),
-			StringLookup.de(9500059), StringLookup.de(9500053), StringLookup.de(9500158), StringLookup.de(9500104), StringLookup.de(9500101),
-			StringLookup.de(9500116), StringLookup.de(9499698), StringLookup.de(9499650), StringLookup.de(9499676), StringLookup.de(9499752),
-			StringLookup.de(9499763), StringLookup.de(9499715), StringLookup.de(9499741), StringLookup.de(9499810), StringLookup.de(9499836),
-			StringLookup.de(9499790), StringLookup.de(9499807), StringLookup.de(9499886), StringLookup.de(9499896), StringLookup.de(9499850),
-			StringLookup.de(9499847), StringLookup.de(9499438), StringLookup.de(9499448), StringLookup.de(9499445), StringLookup.de(9499399),
-			StringLookup.de(9499494), StringLookup.de(9499459), StringLookup.de(9499474), StringLookup.de(9499567), StringLookup.de(9499528),
-			StringLookup.de(9499545), StringLookup.de(9499624), StringLookup.de(9499647), StringLookup.de(9499593), StringLookup.de(9499608),
-			StringLookup.de(9499179), StringLookup.de(9499172), StringLookup.de(9499189), StringLookup.de(9499166), StringLookup.de(9499257),
-			StringLookup.de(9499252), StringLookup.de(9499200), StringLookup.de(9499307), StringLookup.de(9499317), StringLookup.de(9499268),
-			StringLookup.de(9499286), StringLookup.de(9499365), StringLookup.de(9499338), StringLookup.de(9499349), StringLookup.de(9498919),
-			StringLookup.de(9498929), StringLookup.de(9498882), StringLookup.de(9498903), StringLookup.de(9498958), StringLookup.de(9498968),
-			StringLookup.de(9499051), StringLookup.de(9499066), StringLookup.de(9499011), StringLookup.de(9499106), StringLookup.de(9499126),
-			StringLookup.de(9499072), StringLookup.de(9499100), StringLookup.de(9498658), StringLookup.de(9498634), StringLookup.de(9498628),
-			StringLookup.de(9498646), StringLookup.de(9498721), StringLookup.de(9498696), StringLookup.de(9498716), StringLookup.de(9498801),
-			StringLookup.de(9498764), StringLookup.de(9498782), StringLookup.de(9498859), StringLookup.de(9498879), StringLookup.de(9498822),
-			StringLookup.de(9498834), StringLookup.de(9498415), StringLookup.de(9498425), StringLookup.de(9498379), StringLookup.de(9498375),
-			StringLookup.de(9498391), StringLookup.de(9498464), StringLookup.de(9498480), StringLookup.de(9498434), StringLookup.de(9498457),
-			StringLookup.de(9498537), StringLookup.de(9498552), StringLookup.de(9498549), StringLookup.de(9498521), StringLookup.de(9498602),
-			StringLookup.de(9498598), StringLookup.de(9498609), StringLookup.de(9498563), StringLookup.de(9498589), StringLookup.de(9498153),
-			StringLookup.de(9498169), StringLookup.de(9498164), StringLookup.de(9498118), StringLookup.de(9498132), StringLookup.de(9498213),
-			StringLookup.de(9498225), StringLookup.de(9498179), StringLookup.de(9498207), StringLookup.de(9498280), StringLookup.de(9498277),
-			StringLookup.de(9498250), StringLookup.de(9498246), StringLookup.de(9498257), StringLookup.de(9498337), StringLookup.de(9498354),
-			StringLookup.de(9498307), StringLookup.de(9498334), StringLookup.de(9497899), StringLookup.de(9497893), StringLookup.de(9497911),
-			StringLookup.de(9497857), StringLookup.de(9497885), StringLookup.de(9497953), StringLookup.de(9497969), StringLookup.de(9497926),
-			StringLookup.de(9497942), StringLookup.de(9498023), StringLookup.de(9498032), StringLookup.de(9498014), StringLookup.de(9498089),
-			StringLookup.de(9498084), StringLookup.de(9498096), StringLookup.de(9498075), StringLookup.de(9497640), StringLookup.de(9497656),
-			StringLookup.de(9497610), StringLookup.de(9497607), StringLookup.de(9497617), StringLookup.de(9497698), StringLookup.de(9497725),
-			StringLookup.de(9497666), StringLookup.de(9497683), StringLookup.de(9497773), StringLookup.de(9497778), StringLookup.de(9497740),
-			StringLookup.de(9497836), StringLookup.de(9497854), StringLookup.de(9497819), StringLookup.de(9497815), StringLookup.de(9497392),
-			StringLookup.de(9497348), StringLookup.de(9497450), StringLookup.de(9497466), StringLookup.de(9497462), StringLookup.de(9497408),
-			StringLookup.de(9497439), StringLookup.de(9497504), StringLookup.de(9497482), StringLookup.de(9497493), StringLookup.de(9497574),
-			StringLookup.de(9497597), StringLookup.de(9497548), StringLookup.de(9497560), StringLookup.de(9497132), StringLookup.de(9497145),
-			StringLookup.de(9497088), StringLookup.de(9497107), StringLookup.de(9497198), StringLookup.de(9497212), StringLookup.de(9497159),
-			StringLookup.de(9497168), StringLookup.de(9497251), StringLookup.de(9497277), StringLookup.de(9497219), StringLookup.de(9497247),
-			StringLookup.de(9497340), StringLookup.de(9497304), StringLookup.de(9496874), StringLookup.de(9496871), StringLookup.de(9496880),
-			StringLookup.de(9496859), StringLookup.de(9496942), StringLookup.de(9496906), StringLookup.de(9496920), StringLookup.de(9497007),
-			StringLookup.de(9496975), StringLookup.de(9497062), StringLookup.de(9497074), StringLookup.de(9497027), StringLookup.de(9496623),
-			StringLookup.de(9496626), StringLookup.de(9496589), StringLookup.de(9496607), StringLookup.de(9496680), StringLookup.de(9496697),
-			StringLookup.de(9496652), StringLookup.de(9496668), StringLookup.de(9496739), StringLookup.de(9496754), StringLookup.de(9496717),
-			StringLookup.de(9496727), StringLookup.de(9496801), StringLookup.de(9496778), StringLookup.de(9496788), StringLookup.de(9496347),
-			StringLookup.de(9496425), StringLookup.de(9496445), StringLookup.de(9496393), StringLookup.de(9496491), StringLookup.de(9496506),
-			StringLookup.de(9496475), StringLookup.de(9496468), StringLookup.de(9496570), StringLookup.de(9496566), StringLookup.de(9496519),
-			StringLookup.de(9496109), StringLookup.de(9496124), StringLookup.de(9496075), StringLookup.de(9496071), StringLookup.de(9496170),
-			StringLookup.de(9496176), StringLookup.de(9496155), StringLookup.de(9496149), StringLookup.de(9496230), StringLookup.de(9496245),
-			StringLookup.de(9496212), StringLookup.de(9496289), StringLookup.de(9496306), StringLookup.de(9496268), StringLookup.de(9495851),
-			StringLookup.de(9495861), StringLookup.de(9500024), StringLookup.de(9495919), StringLookup.de(9495874), StringLookup.de(9495900),
-			StringLookup.de(9495981), StringLookup.de(9495999), StringLookup.de(9495942), StringLookup.de(9495958), StringLookup.de(9496032),
-			StringLookup.de(9496060), StringLookup.de(9496004), StringLookup.de(9495597), StringLookup.de(9495609), StringLookup.de(9495562)})
+			StringTable.de(9500024), StringTable.de(9499980), StringTable.de(9499999), StringTable.de(9500077), StringTable.de(9500041),
+			StringTable.de(9500059), StringTable.de(9500053), StringTable.de(9500158), StringTable.de(9500104), StringTable.de(9500101),
+			StringTable.de(9500116), StringTable.de(9499698), StringTable.de(9499650), StringTable.de(9499676), StringTable.de(9499752),
+			StringTable.de(9499763), StringTable.de(9499715), StringTable.de(9499741), StringTable.de(9499810), StringTable.de(9499836),
+			StringTable.de(9499790), StringTable.de(9499807), StringTable.de(9499886), StringTable.de(9499896), StringTable.de(9499850),
+			StringTable.de(9499847), StringTable.de(9499438), StringTable.de(9499448), StringTable.de(9499445), StringTable.de(9499399),
+			StringTable.de(9499494), StringTable.de(9499459), StringTable.de(9499474), StringTable.de(9499567), StringTable.de(9499528),
+			StringTable.de(9499545), StringTable.de(9499624), StringTable.de(9499647), StringTable.de(9499593), StringTable.de(9499608),
+			StringTable.de(9499179), StringTable.de(9499172), StringTable.de(9499189), StringTable.de(9499166), StringTable.de(9499257),
+			StringTable.de(9499252), StringTable.de(9499200), StringTable.de(9499307), StringTable.de(9499317), StringTable.de(9499268),
+			StringTable.de(9499286), StringTable.de(9499365), StringTable.de(9499338), StringTable.de(9499349), StringTable.de(9498919),
+			StringTable.de(9498929), StringTable.de(9498882), StringTable.de(9498903), StringTable.de(9498958), StringTable.de(9498968),
+			StringTable.de(9499051), StringTable.de(9499066), StringTable.de(9499011), StringTable.de(9499106), StringTable.de(9499126),
+			StringTable.de(9499072), StringTable.de(9499100), StringTable.de(9498658), StringTable.de(9498634), StringTable.de(9498628),
+			StringTable.de(9498646), StringTable.de(9498721), StringTable.de(9498696), StringTable.de(9498716), StringTable.de(9498801),
+			StringTable.de(9498764), StringTable.de(9498782), StringTable.de(9498859), StringTable.de(9498879), StringTable.de(9498822),
+			StringTable.de(9498834), StringTable.de(9498415), StringTable.de(9498425), StringTable.de(9498379), StringTable.de(9498375),
+			StringTable.de(9498391), StringTable.de(9498464), StringTable.de(9498480), StringTable.de(9498434), StringTable.de(9498457),
+			StringTable.de(9498537), StringTable.de(9498552), StringTable.de(9498549), StringTable.de(9498521), StringTable.de(9498602),
+			StringTable.de(9498598), StringTable.de(9498609), StringTable.de(9498563), StringTable.de(9498589), StringTable.de(9498153),
+			StringTable.de(9498169), StringTable.de(9498164), StringTable.de(9498118), StringTable.de(9498132), StringTable.de(9498213),
+			StringTable.de(9498225), StringTable.de(9498179), StringTable.de(9498207), StringTable.de(9498280), StringTable.de(9498277),
+			StringTable.de(9498250), StringTable.de(9498246), StringTable.de(9498257), StringTable.de(9498337), StringTable.de(9498354),
+			StringTable.de(9498307), StringTable.de(9498334), StringTable.de(9497899), StringTable.de(9497893), StringTable.de(9497911),
+			StringTable.de(9497857), StringTable.de(9497885), StringTable.de(9497953), StringTable.de(9497969), StringTable.de(9497926),
+			StringTable.de(9497942), StringTable.de(9498023), StringTable.de(9498032), StringTable.de(9498014), StringTable.de(9498089),
+			StringTable.de(9498084), StringTable.de(9498096), StringTable.de(9498075), StringTable.de(9497640), StringTable.de(9497656),
+			StringTable.de(9497610), StringTable.de(9497607), StringTable.de(9497617), StringTable.de(9497698), StringTable.de(9497725),
+			StringTable.de(9497666), StringTable.de(9497683), StringTable.de(9497773), StringTable.de(9497778), StringTable.de(9497740),
+			StringTable.de(9497836), StringTable.de(9497854), StringTable.de(9497819), StringTable.de(9497815), StringTable.de(9497392),
+			StringTable.de(9497348), StringTable.de(9497450), StringTable.de(9497466), StringTable.de(9497462), StringTable.de(9497408),
+			StringTable.de(9497439), StringTable.de(9497504), StringTable.de(9497482), StringTable.de(9497493), StringTable.de(9497574),
+			StringTable.de(9497597), StringTable.de(9497548), StringTable.de(9497560), StringTable.de(9497132), StringTable.de(9497145),
+			StringTable.de(9497088), StringTable.de(9497107), StringTable.de(9497198), StringTable.de(9497212), StringTable.de(9497159),
+			StringTable.de(9497168), StringTable.de(9497251), StringTable.de(9497277), StringTable.de(9497219), StringTable.de(9497247),
+			StringTable.de(9497340), StringTable.de(9497304), StringTable.de(9496874), StringTable.de(9496871), StringTable.de(9496880),
+			StringTable.de(9496859), StringTable.de(9496942), StringTable.de(9496906), StringTable.de(9496920), StringTable.de(9497007),
+			StringTable.de(9496975), StringTable.de(9497062), StringTable.de(9497074), StringTable.de(9497027), StringTable.de(9496623),
+			StringTable.de(9496626), StringTable.de(9496589), StringTable.de(9496607), StringTable.de(9496680), StringTable.de(9496697),
+			StringTable.de(9496652), StringTable.de(9496668), StringTable.de(9496739), StringTable.de(9496754), StringTable.de(9496717),
+			StringTable.de(9496727), StringTable.de(9496801), StringTable.de(9496778), StringTable.de(9496788), StringTable.de(9496347),
+			StringTable.de(9496425), StringTable.de(9496445), StringTable.de(9496393), StringTable.de(9496491), StringTable.de(9496506),
+			StringTable.de(9496475), StringTable.de(9496468), StringTable.de(9496570), StringTable.de(9496566), StringTable.de(9496519),
+			StringTable.de(9496109), StringTable.de(9496124), StringTable.de(9496075), StringTable.de(9496071), StringTable.de(9496170),
+			StringTable.de(9496176), StringTable.de(9496155), StringTable.de(9496149), StringTable.de(9496230), StringTable.de(9496245),
+			StringTable.de(9496212), StringTable.de(9496289), StringTable.de(9496306), StringTable.de(9496268), StringTable.de(9495851),
+			StringTable.de(9495861), StringTable.de(9500024), StringTable.de(9495919), StringTable.de(9495874), StringTable.de(9495900),
+			StringTable.de(9495981), StringTable.de(9495999), StringTable.de(9495942), StringTable.de(9495958), StringTable.de(9496032),
+			StringTable.de(9496060), StringTable.de(9496004), StringTable.de(9495597), StringTable.de(9495609), StringTable.de(9495562)})
 		Me.cboCountry.Location = New System.Drawing.Point(268, 104)
 		Me.cboCountry.Name = "cboCountry"
 		Me.cboCountry.Size = New System.Drawing.Size(155, 21)
@@ -607,7 +607,7 @@ Partial Class frmRegister
 		Me.txtRegWelcome.Size = New System.Drawing.Size(297, 75)
 		Me.txtRegWelcome.TabIndex = 24
 		Me.txtRegWelcome.TabStop = False
-		Me.txtRegWelcome.Text = StringLookup.de(9495084)
+		Me.txtRegWelcome.Text = StringTable.de(9495084)
 		'
 		'cmbFoundOut
 		'
@@ -615,10 +615,10 @@ Partial Class frmRegister
 		Me.cmbFoundOut.Cursor = System.Windows.Forms.Cursors.Default
 		Me.cmbFoundOut.ForeColor = System.Drawing.SystemColors.WindowText
 		Me.cmbFoundOut.Items.AddRange(New Object() {
-			StringLookup.de(9495225), StringLookup.de(9495169), StringLookup.de(9495186), StringLookup.de(9495268),
-			StringLookup.de(9495242), StringLookup.de(9495233), StringLookup.de(9495262), StringLookup.de(9494826),
-			StringLookup.de(9494846), StringLookup.de(9494795), StringLookup.de(9494789), StringLookup.de(9501716),
-			StringLookup.de(9494888)})
+			StringTable.de(9495225), StringTable.de(9495169), StringTable.de(9495186), StringTable.de(9495268),
+			StringTable.de(9495242), StringTable.de(9495233), StringTable.de(9495262), StringTable.de(9494826),
+			StringTable.de(9494846), StringTable.de(9494795), StringTable.de(9494789), StringTable.de(9501716),
+			StringTable.de(9494888)})
 		Me.cmbFoundOut.Location = New System.Drawing.Point(8, 149)
 		Me.cmbFoundOut.Name = "cmbFoundOut"
 		Me.cmbFoundOut.RightToLeft = System.Windows.Forms.RightToLeft.No

@@ -305,9 +305,9 @@ Public Class frmRegister
 						
 						' The SER= request checks the serial alone. Step 2 sends the full details
 						' separately.
-						Call ConnectionHelper.ed([Global].PublicKey, "SER=" & txtSerial.Text, activationClient)
+						Call JC.Online.sendText("SER=" & txtSerial.Text, activationClient, [Global].PublicKey)
 						Call ErrLog("Calling ReadandDecryptStream()", "StartActivation")
-						Dim encryptedResponse As String = System.Text.Encoding.ASCII.GetString(ConnectionHelper.eg([Global].PublicKey, activationClient))
+						Dim encryptedResponse As String = System.Text.Encoding.ASCII.GetString(JC.Online.receiveBytes(activationClient, [Global].PublicKey))
 						
 						Call ErrLog("ReadandDecryptStream has returned. decrypted response string is  ", "StartActivation")
 						
@@ -420,7 +420,7 @@ Public Class frmRegister
 							
 							' Fields are positional and separated by "^" without escaping. A caret
 							' inside a name or email adds a field and shifts every field after it.
-							Dim encryptString_render_less_detailed As String = StringLookup.de(9476381) & [Global].ActivationInfo.osserial & "^" & CStr([Global].TrialProductID) & "^" & txtFirstName.Text & "^" & txtLastName.Text & "^" & txtemail.Text & "^" & String.Join(StringLookup.de(9494433), [Global].ActivationInfo.mac)
+							Dim encryptString_render_less_detailed As String = StringTable.de(9476381) & [Global].ActivationInfo.osserial & "^" & CStr([Global].TrialProductID) & "^" & txtFirstName.Text & "^" & txtLastName.Text & "^" & txtemail.Text & "^" & String.Join(StringTable.de(9494433), [Global].ActivationInfo.MacAddresses)
 							Dim encryptstring As String = encryptString_render_less_detailed & "^" & [Global].ActivationInfo.OS & "^" & CStr([Global].ActivationInfo.RAM) & "^" & CStr([Global].ActivationInfo.Language) & "^" & [Global].ActivationInfo.CPU & "^" & [Global].ActivationInfo.Video & "^" & CFO & "^" & [Global].ActivationInfo.CPUmaxSpeed & "^" & [Global].ActivationInfo.Affiliate
 							ProgressBar1.Value = 2
 							
@@ -429,16 +429,16 @@ Public Class frmRegister
 							
 							' The ACT= prefix marks a trial activation request, unlike the SER=
 							' serial check in step 1.
-							Call ConnectionHelper.ed([Global].PublicKey, "ACT=" & encryptstring, activationClient)
+							Call JC.Online.sendText("ACT=" & encryptstring, activationClient, [Global].PublicKey)
 							
 							'TRACING
 							Call ErrLog("ReadAndDecrypt stream has returned...", "StartActivation")
 							
-							Dim activationResponse As String = System.Text.Encoding.ASCII.GetString(ConnectionHelper.eg([Global].PublicKey, activationClient))
+							Dim activationResponse As String = System.Text.Encoding.ASCII.GetString(JC.Online.receiveBytes(activationClient, [Global].PublicKey))
 							Call ErrLog("ReadandDecryptStream has returned. decrypted response string is  ", "StartActivation")
 							ProgressBar1.Value = 3
 							
-							Call ErrLog(StringLookup.de(9476492), "StartActivation")
+							Call ErrLog(StringTable.de(9476492), "StartActivation")
 							Dim trialAction As String = Activation.getAction(activationResponse)
 							Activation.ProcessReturn(activationResponse, trialAction, activationClient)
 							ProgressBar1.Value = 4
@@ -468,11 +468,11 @@ Public Class frmRegister
 							
 							' connected wohooo :-)
 							act_data_string = String.Join("^", New String() {txtSerial.Text, txtFirstName.Text, txtLastName.Text, txtemail.Text, txtState.Text, txtAddress.Text, cboCountry.Text, txtZip.Text, txtPhone.Text, txtCity.Text})
-							act_data_string = StringLookup.de(9476578) & act_data_string
-							Call ConnectionHelper.ed([Global].PublicKey, act_data_string, activationClient)
+							act_data_string = StringTable.de(9476578) & act_data_string
+							Call JC.Online.sendText(act_data_string, activationClient, [Global].PublicKey)
 							
 							' CInt throws if the decrypted reply is not a whole number.
-							ActivationResponse_NEW = CInt(System.Text.Encoding.ASCII.GetString(ConnectionHelper.eg([Global].PublicKey, activationClient)))
+							ActivationResponse_NEW = CInt(System.Text.Encoding.ASCII.GetString(JC.Online.receiveBytes(activationClient, [Global].PublicKey)))
 							
 							ProgressBar1.Value = 2
 							

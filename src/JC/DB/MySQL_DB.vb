@@ -256,7 +256,7 @@ Public Class MySQL_DB
 		cmd.Connection = Connection
 		cmd.Transaction = trans
 		Try
-			For Each sql In NonQueries
+			For Each sql As String In NonQueries
 				cmd.CommandText = sql
 				cmd.ExecuteNonQuery()
 			Next

@@ -536,8 +536,8 @@ Public Class Activation
                         newKeyFile.ErrorType = DataArr(3)
                         newKeyFile.ActivationProblem = CBool(DataArr(4))
                         newKeyFile.istrial = CBool(DataArr(5))
-                        newKeyFile.trialStartdate = CDate(DataArr(6))
-                        newKeyFile.LastRunDate = CDate(DataArr(7))
+                        newKeyFile.trialStartdate = Date.ParseExact(DataArr(6), "MMddyy", Globalization.CultureInfo.InvariantCulture)
+                        newKeyFile.LastRunDate = Date.ParseExact(DataArr(7), "MMddyy", Globalization.CultureInfo.InvariantCulture)
                         If BadIV = True Then
                             ErrLog("Resaving with correct IV", "Load KeyFile")
                             WriteKeyFile(newKeyFile)

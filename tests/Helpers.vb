@@ -7,7 +7,7 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Answers the message boxes that open on this thread, recording their texts, and runs a test's
-''' steps, one a tick while a form shows and no box does. A timer does not tick again while its own
+''' steps, one a tick while a dialog shows and no box does. A timer does not tick again while its own
 ''' handler runs, so boxes have a timer of their own. Disposing closes the forms left open.
 ''' </summary>
 Friend Class UI
@@ -46,7 +46,7 @@ Friend Class UI
     End Sub
 
     Private Sub stepTimer_Tick(sender As Object, e As EventArgs) Handles stepTimer.Tick
-        If steps.Count > 0 AndAlso Not Boxes.Any AndAlso Application.OpenForms.Cast(Of Form).Any(Function(f) f.Visible) Then steps.Dequeue()()
+        If steps.Count > 0 AndAlso Not Boxes.Any AndAlso Application.OpenForms.Cast(Of Form).Any(Function(f) f.Modal AndAlso f.Visible) Then steps.Dequeue()()
     End Sub
 
     ''' <summary>Lets the timer run until every step has run and no message box waits.</summary>
@@ -118,5 +118,35 @@ Friend Module Fixture
     ''' <summary>The key file as the check's own loader reads it.</summary>
     Public Function LoadKeyFile() As KeyFileType
         Return CType(GetType(Activation).GetMethod("LoadKeyfile", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing), KeyFileType)
+    End Function
+    Private openers As String
+
+    ''' <summary>
+    ''' Mono's Process.Start opens a URL by running the program that PATH holds under the URL's own
+    ''' name (it starts no xdg-open here). This puts such a program on PATH for url; it writes the
+    ''' URL into the file whose path this returns.
+    ''' </summary>
+    Public Function Opener(ByVal url As String) As String
+        If openers Is Nothing Then
+            openers = TempFolder()
+            Environment.SetEnvironmentVariable("PATH", openers & ":" & Environment.GetEnvironmentVariable("PATH"))
+        End If
+        Dim program As String = openers & "/" & url.Replace("//", "/")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(program))
+        IO.File.WriteAllText(program, "#!/bin/sh" & vbLf & "echo " & url & " > '" & program & ".opened'" & vbLf)
+        Process.Start("chmod", "+x '" & program & "'").WaitForExit()
+        IO.File.Delete(program & ".opened")
+        Return program & ".opened"
+    End Function
+
+    ''' <summary>The text of a file that another process writes, once it is there.</summary>
+    Public Function WhenWritten(ByVal file As String) As String
+        Dim deadline As Date = Now.AddSeconds(10)
+        While Not IO.File.Exists(file) AndAlso Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Threading.Thread.Sleep(100)
+        Return If(IO.File.Exists(file), IO.File.ReadAllText(file).Trim, "")
     End Function
 End Module

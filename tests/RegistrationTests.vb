@@ -14,6 +14,7 @@ Public Class RegistrationTests
         Dim box As frmRegister = [Global].RegBox
         Using ui As New UI()
             box.Show()
+            Assert.Equal({245, 13}, {box.cboCountry.Items.Count, box.cmbFoundOut.Items.Count})
             Assert.True(box.Option1.Checked)
             box.OKButton.PerformClick()
             Assert.True(box.Frame3.Visible)
@@ -123,6 +124,7 @@ Public Class RegistrationTests
             PressKeys(box, Keys.A Or Keys.Control Or Keys.Shift)
             Dim form As KeyDebugForm = Application.OpenForms.OfType(Of KeyDebugForm).Single
             Assert.Equal("PAYPAL-1", form.txtSerial.Text)
+            Assert.StartsWith("Give your personal code to support", form.Label4.Text)
             Assert.Matches("^[0-9A-F]{5}(-[0-9A-F]{1,5})+$", form.txtCode.Text)
 
             form.txtCode2.Text = "00000-00000"

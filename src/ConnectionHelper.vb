@@ -5,12 +5,13 @@ Public NotInheritable Class ConnectionHelper
     ''' Opens a TCP connection to the server and returns its stream, or Nothing when it cannot connect.
     ''' </summary>
     Public Shared Function makeConnection(ByVal server As ConnectionInfo, ByVal noDelay As Boolean) As NetworkStream
+        Dim client As New TcpClient
         Try
-            Dim client As New TcpClient
             client.NoDelay = noDelay
             client.Connect(server.host, server.port)
             Return client.GetStream
         Catch
+            client.Close()
             Return Nothing
         End Try
     End Function

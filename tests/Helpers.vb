@@ -139,14 +139,20 @@ Friend Module Fixture
         Return program & ".opened"
     End Function
 
-    ''' <summary>The text of a file that another process writes, once it is there.</summary>
-    Public Function WhenWritten(ByVal file As String) As String
-        Dim deadline As Date = Now.AddSeconds(10)
-        While Not IO.File.Exists(file) AndAlso Now < deadline
+    ''' <summary>Waits, letting this thread's forms work, until the condition holds; fails after 30 seconds.</summary>
+    Public Sub WaitFor(ByVal condition As Func(Of Boolean))
+        Dim deadline As Date = Now.AddSeconds(30)
+        While Not condition() AndAlso Now < deadline
             Application.DoEvents()
             Threading.Thread.Sleep(50)
         End While
+        Assert.True(condition())
+    End Sub
+
+    ''' <summary>The text of a file that another process writes, once it is there.</summary>
+    Public Function WhenWritten(ByVal file As String) As String
+        WaitFor(Function() IO.File.Exists(file))
         Threading.Thread.Sleep(100)
-        Return If(IO.File.Exists(file), IO.File.ReadAllText(file).Trim, "")
+        Return IO.File.ReadAllText(file).Trim
     End Function
 End Module

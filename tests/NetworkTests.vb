@@ -5,14 +5,6 @@ Imports System.Net.Sockets
 ''' <summary>JC.Online's framed transfer, and the LAN server and client.</summary>
 Public Class NetworkTests
 
-    Private Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim deadline As Date = Now.AddSeconds(30)
-        While Not condition() AndAlso Now < deadline
-            Threading.Thread.Sleep(50)
-        End While
-        Assert.True(condition())
-    End Sub
-
     Private Sub Record(ByVal list As List(Of String), ByVal item As String)
         SyncLock list
             list.Add(item)

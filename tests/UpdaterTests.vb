@@ -39,15 +39,6 @@ Public Class UpdaterTests
         web.Stop()
     End Sub
 
-    Private Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim deadline As Date = Now.AddSeconds(30)
-        While Not condition() AndAlso Now < deadline
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        End While
-        Assert.True(condition())
-    End Sub
-
     <Fact>
     Public Sub UpdateInfoIsRead()
         Dim info As stxUpdater.UpdateInformation = stxUpdater.getUpdateInfo(1, site & "info")

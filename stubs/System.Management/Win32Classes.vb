@@ -75,7 +75,7 @@ Friend Module Win32Classes
             For Each unicast As UnicastIPAddressInformation In nic.GetIPProperties.UnicastAddresses
                 If unicast.Address.AddressFamily = AddressFamily.InterNetwork Then
                     addresses.Add(unicast.Address.ToString)
-                    masks.Add(If(unicast.IPv4Mask Is Nothing, "255.255.255.0", unicast.IPv4Mask.ToString))
+                    masks.Add(unicast.IPv4Mask.ToString)
                 End If
             Next
             Dim mac() As Byte = nic.GetPhysicalAddress.GetAddressBytes

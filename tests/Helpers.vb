@@ -49,13 +49,9 @@ Friend Class UI
         If steps.Count > 0 AndAlso Not Boxes.Any AndAlso Application.OpenForms.Cast(Of Form).Any(Function(f) f.Modal AndAlso f.Visible) Then steps.Dequeue()()
     End Sub
 
-    ''' <summary>Lets the timer run until every step has run and no message box waits.</summary>
+    ''' <summary>Lets the timers run until every step has run and no message box waits.</summary>
     Public Sub Pump()
-        Dim deadline As Date = Now.AddSeconds(30)
-        While (steps.Count > 0 OrElse OpenBox() IsNot Nothing) AndAlso Now < deadline
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        End While
+        WaitFor(Function() steps.Count = 0 AndAlso OpenBox() Is Nothing)
         Application.DoEvents()
     End Sub
 

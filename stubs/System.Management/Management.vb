@@ -18,7 +18,7 @@ Public Class ManagementObjectSearcher
     ' Only "Select * From ClassName" is asked for: the class is the query's last word.
     Public Function [Get]() As ManagementObjectCollection
         Dim words() As String = _query.QueryString.Trim.Split(" "c)
-        Return New ManagementObjectCollection(Win32Classes.Instances(words(words.Length - 1)))
+        Return New ManagementClass(words(words.Length - 1)).GetInstances
     End Function
 End Class
 

@@ -69,7 +69,7 @@ Public Module modStringManipulation
 		Return bAns
 	End Function
 	Public Function integerToByteArraySlower(ByVal theInt As Int32) As Byte()
-		Dim bytes(4) As Byte
+		Dim bytes(3) As Byte
 		bytes(0) = CType(theInt And 255, Byte)
 		bytes(1) = CType((theInt And 65280) >> 8, Byte)
 		bytes(2) = CType((theInt And 16711680) >> 16, Byte)
@@ -83,7 +83,7 @@ Public Module modStringManipulation
 	End Sub
 
 	Public Function byteArrayToString(ByRef theBytes() As Byte) As String
-		Return theBytes.ToString
+		Return JC.Data.byteArrayToStr(theBytes)
 	End Function
 
 	Public Function readRtfToString(ByVal path As String) As String

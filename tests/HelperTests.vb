@@ -14,6 +14,7 @@ Public Class HelperTests
         Dim cipher As String = JC.Crypto.EncryptString("secret text", key, iv)
         Assert.DoesNotContain("secret", cipher)
         Assert.Equal("secret text", JC.Crypto.DecryptString(cipher, key, iv))
+        Assert.Equal("Grüße 東", JC.Crypto.DecryptString(JC.Crypto.EncryptString("Grüße 東", key, iv), key, iv))
         Assert.Equal("", JC.Crypto.DecryptString(cipher, JC.Crypto.generateKeyAES("other phrase", JC.Crypto.KeyStrength.AES_256), iv))
 
         ' Past 1 MiB the encryption is written in blocks.
@@ -89,7 +90,8 @@ Public Class HelperTests
         Assert.Equal(2L, findStringIn2Dstring({"b", "x", "B"}, "b", True))
         Assert.Equal(0L, findStringIn2Dstring({"b", "x", "B"}, "b", False))
         Assert.Equal(-1L, findStringIn2Dstring({"b"}, "z", False))
-        Assert.Equal(New Byte() {4, 3, 2, 1, 0}, integerToByteArraySlower(&H1020304))
+        Assert.Equal(New Byte() {&H78, &H56, &H34, &H12}, integerToByteArraySlower(&H12345678))
+        Assert.Equal("Hi there", byteArrayToString(Text.Encoding.ASCII.GetBytes("Hi there")))
 
         Dim file As String = IO.Path.Combine(TempFolder(), "saved.txt")
         Assert.True(SaveTextToFile("grüße", file))

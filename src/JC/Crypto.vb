@@ -277,7 +277,7 @@ Public Class Crypto
             Dim byteText() As Byte = Convert.FromBase64String(strText)
             byteText = DecryptByteArray(byteText, Key, IV)
 
-            Return System.Text.Encoding.ASCII.GetString(byteText)
+            Return System.Text.Encoding.UTF8.GetString(byteText)
         Catch
             Return String.Empty
         End Try

@@ -101,8 +101,9 @@ Public Class stxUpdater
         If completeDelegate Is Nothing Then
             completeDelegate = AddressOf RunDownloadedUpdate
         End If
-        DownloadFile(updateInfo.updateURL, localPath, progressDelegate, completeDelegate)
-        If frmUpdateProgress IsNot Nothing Then
+        If DownloadFile(updateInfo.updateURL, localPath, progressDelegate, completeDelegate) Is Nothing Then
+            MsgBox(failedMessage, , "Update Info")
+        ElseIf frmUpdateProgress IsNot Nothing Then
             Application.Run(frmUpdateProgress)
         End If
     End Sub
@@ -120,7 +121,7 @@ Public Class stxUpdater
                 updateInfoS = updateInfoS.Replace("« prv", String.Empty)
 
                 For Each part As String In updateInfoS.Split(vbCr)
-                    namevalue = part.Split("="c)
+                    namevalue = part.TrimStart(vbLf).Split({"="c}, 2)
                     name = namevalue(0).ToLower
 
                     If (name = "newversion") Then
@@ -210,7 +211,7 @@ Public Class stxUpdater
     Private Sub WbFileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         WbProgressDelegate.Invoke("Download Complete", 1)
 
-        If IO.File.Exists(localPath) Then
+        If e.Error Is Nothing AndAlso Not e.Cancelled AndAlso IO.File.Exists(localPath) Then
             completeDelegate.Invoke()
         Else
             MsgBox(failedMessage, , "Update Info")

@@ -18,8 +18,11 @@ Public Class UpdaterTests
                     Try
                         Dim context As HttpListenerContext = web.GetContext
                         Dim body As String = setup & New String("#"c, 50000)
+                        Dim info As String = "newversion=5" & vbCr & "forced=false" & vbCr & "updateurl=" & site & "setup.sh" & vbCr & "changelog=Fixes" & vbCr & "news=Hello" & vbCr & "newsversion=2"
                         If context.Request.Url.AbsolutePath = "/info" Then
-                            body = "newversion=5" & vbCr & "forced=false" & vbCr & "updateurl=" & site & "setup.sh" & vbCr & "changelog=Fixes" & vbCr & "news=Hello" & vbCr & "newsversion=2"
+                            body = info
+                        ElseIf context.Request.Url.AbsolutePath = "/crlf" Then
+                            body = info.Replace(vbCr, vbCrLf)
                         ElseIf context.Request.Url.AbsolutePath = "/bad" Then
                             body = "newversion=soon"
                         End If
@@ -41,9 +44,11 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub UpdateInfoIsRead()
-        Dim info As stxUpdater.UpdateInformation = stxUpdater.getUpdateInfo(1, site & "info")
-        Assert.Equal({"5", "False", site & "setup.sh", "Fixes", "Hello", "2"},
-                     {CStr(info.version), CStr(info.forced), info.updateURL, info.changeLog, info.news, CStr(info.newsVersion)})
+        For Each lines As String In {"info", "crlf"}
+            Dim info As stxUpdater.UpdateInformation = stxUpdater.getUpdateInfo(1, site & lines)
+            Assert.Equal({"5", "False", site & "setup.sh", "Fixes", "Hello", "2"},
+                         {CStr(info.version), CStr(info.forced), info.updateURL, info.changeLog, info.news, CStr(info.newsVersion)})
+        Next
         Assert.Equal(-1, stxUpdater.getUpdateInfo(1, site & "bad").version)
         Assert.Equal(-1, stxUpdater.getUpdateInfo(1, "http://localhost:" & FreePort() & "/info").version)
     End Sub
@@ -66,6 +71,16 @@ Public Class UpdaterTests
         Process.Start("chmod", "+x " & localPath).WaitForExit()
         updater.RunDownloadedUpdate()
         Assert.Equal("/SILENT", WhenWritten(localPath & ".ran"))
+
+        ' A failed download runs nothing, not even the file already there, and says so.
+        updater.updateInfo.updateURL = "http://localhost:" & FreePort() & "/setup.sh"
+        completed = False
+        Using ui As New UI()
+            Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+            updater.PerformUpdate("failed", Sub(text, percent) Return, Sub() completed = True)
+            WaitFor(Function() ui.Messages.Contains("failed") OrElse completed)
+        End Using
+        Assert.False(completed)
     End Sub
 
     <Fact>

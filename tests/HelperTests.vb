@@ -28,6 +28,7 @@ Public Class HelperTests
     Public Sub DesRsaHashesAndRandomHex()
         Dim des As String = JC.Crypto.EncryptDES("plain words", "des key")
         Assert.Equal("plain words", JC.Crypto.DecryptDES(des, "des key"))
+        Assert.Equal("Grüße 東", JC.Crypto.DecryptDES(JC.Crypto.EncryptDES("Grüße 東", "des key"), "des key"))
         Assert.Equal("", JC.Crypto.DecryptDES(des, "wrong key"))
 
         Dim keys() As String = JC.Crypto.generateKeysRSA()

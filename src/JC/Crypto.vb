@@ -10,7 +10,7 @@ Public Class Crypto
         Dim dsEncrypt As New System.Security.Cryptography.TripleDESCryptoServiceProvider
         dsEncrypt.Key = System.Convert.FromBase64String(md5(key))
         dsEncrypt.Mode = CipherMode.ECB
-        Dim inputByteArray() As Byte = System.Text.Encoding.ASCII.GetBytes(stringToEncrypt)
+        Dim inputByteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(stringToEncrypt)
 
         Return Convert.ToBase64String(dsEncrypt.CreateEncryptor().TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
 
@@ -23,7 +23,7 @@ Public Class Crypto
             dsDecrypt.Mode = CipherMode.ECB
             Dim inputByteArray() As Byte = Convert.FromBase64String(encryptedString)
 
-            Return System.Text.Encoding.ASCII.GetString(dsDecrypt.CreateDecryptor.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
+            Return System.Text.Encoding.UTF8.GetString(dsDecrypt.CreateDecryptor.TransformFinalBlock(inputByteArray, 0, inputByteArray.Length))
         Catch
             Return "" 'Arranged to fail silently.
         End Try
@@ -288,9 +288,12 @@ Public Class Crypto
         Dim inpStream As New MemoryStream(data)
         Dim cryptorStream As New CryptoStream(inpStream, rjindael.CreateDecryptor(Key, IV), CryptoStreamMode.Read)
         Dim outStream(data.Length) As Byte 'Array to contain result
-        Dim cnt As Integer
+        Dim cnt, read As Integer
 
-        cnt = cryptorStream.Read(outStream, 0, outStream.Length) 'Remember length
+        Do 'Read until the stream ends; one read may return only part of the data
+            read = cryptorStream.Read(outStream, cnt, outStream.Length - cnt)
+            cnt += read 'Remember length
+        Loop While read > 0
 
         ReDim Preserve outStream(cnt - 1)               'Resize to actual length
 

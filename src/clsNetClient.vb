@@ -40,12 +40,12 @@ Public Class clsNetClient
         Try
             If connection Is Nothing Then
                 connection = New TcpClient
-                connection.SendBufferSize = sendSizeBuffer
-                connection.ReceiveBufferSize = receiveBufferSize
             Else
                 connection.Close()
                 connection = New TcpClient
             End If
+            connection.SendBufferSize = sendSizeBuffer
+            connection.ReceiveBufferSize = receiveBufferSize
             connection.NoDelay = nodelay
             connection.Connect(ip, port)
         Catch
@@ -56,6 +56,8 @@ Public Class clsNetClient
         If connected Then
             close()
         End If
+        g_bStopped = False
+        DisposalCompleted = False
 
         makeConnection(ip, port, noDelaySending, sendBuffer, receiveBuffer)
         If connected Then
@@ -64,7 +66,7 @@ Public Class clsNetClient
             sendData(data, timeOut, stream)
 
             Dim recvData As Byte() = receiveData(stream, 15000)
-            If ASCII.GetString(recvData).ToLower.Contains(pongReturnString.ToLower) Then
+            If recvData IsNot Nothing AndAlso ASCII.GetString(recvData).ToLower.Contains(pongReturnString.ToLower) Then
                 Dim t() As String
                 t = ASCII.GetString(recvData).Split(";")
                 data = ASCII.GetBytes(ip)
@@ -214,6 +216,7 @@ Public Class clsNetClient
     Public Sub startStreamWatcher()
         Dim t As New Thread(New ParameterizedThreadStart(AddressOf streamWatcher))
         t.Name = "Client watching thread"
+        t.IsBackground = True
         t.Start(connection.GetStream)
     End Sub
 
@@ -262,12 +265,15 @@ Public Class clsNetClient
             Const receiveChunkSize As Integer = 8192
             Dim ms As New MemoryStream
             Dim t As DateTime = Now
+            curStream.ReadTimeout = receiveTimeOutMS
             While ms.Length <> dataLengthIncoming AndAlso Now <= t.AddMilliseconds(receiveTimeOutMS)
                 'in case data is split up in the pipeline we read it in pieces until the whole message has arrived
                 ReDim retVal(CInt(Math.Min(dataLengthIncoming - ms.Length, CLng(receiveChunkSize))) - 1)
                 bytesRead = curStream.Read(retVal, 0, retVal.Length)
+                If bytesRead <= 0 Then Return Nothing 'closed before the whole message arrived
                 ms.Write(retVal, 0, bytesRead)
             End While
+            If ms.Length <> dataLengthIncoming Then Return Nothing
 
             receiveData = ms.ToArray()
         Catch
@@ -308,6 +314,7 @@ Public Class clsNetClient
                         cl.Close()
                     End If
                 Catch
+                    cl.Close()
                     Application.DoEvents()
                 End Try
             End If

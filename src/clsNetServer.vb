@@ -99,9 +99,11 @@ Public Class clsNetServer
     End Function
 
     Public Sub ServerBroadcast(ByVal message As String)
-        For Each conn As clsNetServerConnection In clientList
-            conn.sendText(message, False)
-        Next
+        SyncLock clientList
+            For Each conn As clsNetServerConnection In clientList
+                conn.sendText(message, False)
+            Next
+        End SyncLock
     End Sub
     Public Sub ServerSendToClient(ByVal message As String, ByVal index As Long, Optional ByVal closeStream As Boolean = False)
         clientList(index).sendText(message, closeStream)
@@ -125,7 +127,9 @@ Public Class clsNetServer
                     curClient = New clsNetServerConnection(client, NoDelay, 16384, 16384)
                     curClient.ip = client.Client.RemoteEndPoint
                     AddHandler curClient.DataArrival, AddressOf SendReceive
-                    clientList.Add(curClient)
+                    SyncLock clientList
+                        clientList.Add(curClient)
+                    End SyncLock
                     RaiseEvent ClientConnected(curClient)
                     curClient.start()
                 Else
@@ -134,6 +138,7 @@ Public Class clsNetServer
                 End If
             End If
         End If
+        If curClient Is Nothing Then client.Close()
     End Sub
 
     Private Function receiveText(ByVal curStream As NetworkStream) As String
@@ -196,12 +201,15 @@ Public Class clsNetServer
             Const receiveChunkSize As Integer = 8192
             Dim ms As New MemoryStream
             Dim t As DateTime = Now
+            curStream.ReadTimeout = receiveTimeOutMS
             While ms.Length <> dataLengthIncoming AndAlso Now <= t.AddMilliseconds(receiveTimeOutMS)
                 'in case data is split up in the pipeline we read it in pieces until the whole message has arrived
                 ReDim retVal(CInt(Math.Min(dataLengthIncoming - ms.Length, CLng(receiveChunkSize))) - 1)
                 bytesRead = curStream.Read(retVal, 0, retVal.Length)
+                If bytesRead <= 0 Then Return Nothing 'closed before the whole message arrived
                 ms.Write(retVal, 0, bytesRead)
             End While
+            If ms.Length <> dataLengthIncoming Then Return Nothing
 
             receiveData = ms.ToArray()
         Catch
@@ -235,9 +243,11 @@ Public Class clsNetServer
     Public Overloads Sub Dispose()
         If Not DisposalCompleted Then
             g_bDisposed = True
-            For Each client As clsNetServerConnection In clientList
-                client.Dispose()
-            Next
+            SyncLock clientList
+                For Each client As clsNetServerConnection In clientList
+                    client.Dispose()
+                Next
+            End SyncLock
             If server IsNot Nothing Then
                 server.Stop()
             End If

@@ -59,6 +59,14 @@ Public Class NetworkTests
         WaitFor(Function() found.Contains("127.0.0.1|TestServer"))
         Assert.Equal(0L, server.getCountOfClientsConnected)
 
+        ' A peer that answers the login with no frame is no server.
+        Dim other As New TcpListener(IPAddress.Loopback, 0)
+        other.Start()
+        Dim answer As Task = Task.Run(Sub() other.AcceptTcpClient.GetStream.Write(New Byte(19) {}, 0, 20))
+        client.connectToServer("127.0.0.1", CType(other.LocalEndpoint, IPEndPoint).Port, "ann", "pw", "Ping:", "pong:", 5000, True, 16384, 16384, "|")
+        answer.Wait()
+        other.Stop()
+
         client.connectToServer("127.0.0.1", port, "ann", "pw", "Ping:", "pong:", 5000, True, 16384, 16384, "|")
         WaitFor(Function() atServer.Contains("Ping://ann|pw|CORE-0"))
         Assert.Equal(1L, server.getCountOfClientsConnected)
@@ -68,7 +76,30 @@ Public Class NetworkTests
         server.ServerBroadcast("to everyone")
         WaitFor(Function() atClient.Contains("to the client") AndAlso atClient.Contains("to everyone"))
 
+        ' Closed, the same client connects and hears again.
+        client.close()
+        client.connectToServer("127.0.0.1", port, "ann", "pw", "Ping:", "pong:", 5000, True, 16384, 16384, "|")
+        WaitFor(Function() server.getCountOfClientsConnected = 2)
+        server.ServerSendToClient("once more", 1)
+        WaitFor(Function() atClient.Contains("once more"))
+
         client.close()
         server.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub MessageCutShortIsNoMessage()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim header As String = "10" & Chr(22) & Chr(5) & Chr(18) & Chr(14)
+        For Each receive As Func(Of NetworkStream, Byte()) In {
+                Function(s) New clsNetClient(0, 0, False, False).receiveData(s, 3000), Function(s) New clsNetServer(0, 0, False, False).receiveData(s, 3000)}
+            Using near As New TcpClient("127.0.0.1", CType(listener.LocalEndpoint, IPEndPoint).Port), far As TcpClient = listener.AcceptTcpClient
+                near.GetStream.Write(Text.Encoding.ASCII.GetBytes(header & "abc"), 0, header.Length + 3)
+                near.Close()
+                Assert.Null(receive(far.GetStream))
+            End Using
+        Next
+        listener.Stop()
     End Sub
 End Class

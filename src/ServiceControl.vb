@@ -5,10 +5,10 @@ Public Class ServiceControl
         Try
             If sc.Status.Equals(ServiceControllerStatus.Paused) Then
                 sc.Continue()
-                sc.WaitForStatus(ServiceControllerStatus.Running)
+                sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
             Else
-                sc.Start()
-                sc.WaitForStatus(ServiceControllerStatus.Running)
+                If Not sc.Status.Equals(ServiceControllerStatus.Running) Then sc.Start()
+                sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
             End If
             Return True
         Catch

@@ -59,8 +59,8 @@ Public Class clsLanguage
                     Dim atD As Long = InStr(CInt(startPos), fileAsAString, "<d>")
                     ' When no further <d> exists, InStr gives 0, which is below atB, so extraction
                     ' still runs and yields just "<d>". The check below clears that. If no <n>
-                    ' follows, atB is 0 and the last entry's distractors are not read.
-                    If (atD < atB) Then
+                    ' follows, atB is 0 and the last entry's distractors are read all the same.
+                    If (atD < atB) Or (atB = 0) Then
                         translationMatrix(questionCounter).distractors = "<d>" & extractText(fileAsAString, "<d>", "</d>", startPos, startPos + 0)
                         If translationMatrix(questionCounter).distractors = "<d>" Then
                             translationMatrix(questionCounter).distractors = String.Empty
@@ -188,7 +188,7 @@ Public Class clsLanguage
             Catch
             End Try
         Next
-        If myControl Is Nothing Then
+        If TypeOf formToTranslate Is Form Then
             'translate the form
             Try
                 formToTranslate.Text = TrimEX(dirtyString(findBestTranslation(formToTranslate.Text, translationMatrix)))
@@ -215,6 +215,7 @@ Public Class clsLanguage
             returnThis = Replace(returnThis, "'É", "E")
             returnThis = Replace(returnThis, "'Ò", "O")
         End If
+        returnThis = Replace(returnThis, "&gt;", ">")
         returnThis = Replace(returnThis, "&gt", ">")
         returnThis = Replace(returnThis, "&lt;", "<")
         returnThis = Replace(returnThis, "&quot;", Chr(34))
@@ -343,6 +344,7 @@ Public Class clsLanguage
         returnThis = TrimEX(returnThis)
         returnThis = Replace(returnThis, "&quot;", Chr(34))
         returnThis = Replace(returnThis, "&lt;", "<")
+        returnThis = Replace(returnThis, "&gt;", ">")
         returnThis = Replace(returnThis, "&gt", ">")
         returnThis = Replace(returnThis, "Õ", ChrW(8217))
         returnThis = Replace(returnThis, "'À", ChrW(192))
@@ -469,7 +471,7 @@ Public Class clsLanguage
         If workingString = "mitglieder" Then
             endResult = "mitglied"
         ElseIf workingString = "erwachsenen" Then
-            endResult = "erwacshene"
+            endResult = "erwachsene"
         ElseIf workingString = "geschaefte" Then
             endResult = "geschaeft"
         ElseIf workingString = "tiere" Then

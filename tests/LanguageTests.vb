@@ -27,6 +27,7 @@ Public Class LanguageTests
             Assert.Empty(ui.Messages)
         End Using
         Assert.Equal(5, clsLanguage.translationMatrix.Where(Function(q) q._text IsNot Nothing).Count)
+        Assert.Equal("Ouvrir", form.Text)
         Assert.Equal("Ouvrir fichier", open.Text)
         Assert.Equal("Fichier", tips.GetToolTip(open))
         Assert.Equal("Enregistrer-sous", saveAs.Text)

@@ -18,10 +18,15 @@ Public Class DatabaseTests
         info.ds.Tables("people").Rows.Add(5, "Eve")
         db.update(info)
         Assert.Equal(3, info.ds.Tables("people").Rows.Count)
+        db.runNonQuery("UPDATE people SET name = 'Ada' WHERE id = 1")
+        info.ds.Tables("people").Rows.Find(1)("name") = "Al"
+        Assert.Throws(Of DBConcurrencyException)(Sub() db.update(info))
+        Assert.Contains("doesn't exist", Assert.ThrowsAny(Of Exception)(Function() db.loadTable("nowhere")).Message)
 
         Dim names As DataTable = db.runSQL("SELECT name FROM people ORDER BY id")
-        Assert.Equal({"Ann", "Bea", "Eve"}, names.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
-        Assert.Equal(0, db.runSQL("SELECT * FROM nowhere").Rows.Count)
+        Assert.Equal({"Ada", "Bea", "Eve"}, names.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("name"))))
+        Assert.Contains("doesn't exist", Assert.ThrowsAny(Of Exception)(Function() db.runSQL("SELECT * FROM nowhere")).Message)
+        Assert.Equal(-1, db.runNonQuery("INSERT INTO people VALUES (9)"))
 
         Using ui As New UI()
             Assert.Equal(-1, db.runNonQuery("INSERT INTO nowhere VALUES (1)"))

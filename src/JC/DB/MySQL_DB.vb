@@ -137,6 +137,7 @@ Public Class MySQL_DB
 			info.ds.Tables(info.TableName).Clear()
 			info.dataAdapter.Fill(info.ds, info.TableName)
 		Catch
+			Throw
 		End Try
 	End Sub
 
@@ -159,6 +160,7 @@ Public Class MySQL_DB
 			t.TableName = table
 			Return t
 		Catch
+			Throw
 		End Try
 	End Function
 
@@ -212,7 +214,7 @@ Public Class MySQL_DB
 			dataAdapter.Fill(ds)
 			Return ds
 		Catch
-
+			Throw
 		End Try
 		Return New DataTable
 	End Function
@@ -239,7 +241,7 @@ Public Class MySQL_DB
 			Catch er As Exception
 				Try
 					If er.Message.ToLower.Contains("column count doesn't") Then
-						Return 1
+						Return -1
 					End If
 					MsgBox(er.Message)
 				Catch

@@ -111,7 +111,7 @@ Public Class clsNetServer
 
     Private Sub addClient(ByVal data As Object)
         Dim client As TcpClient = CType(data, TcpClient)
-        Dim curClient As clsNetServerConnection
+        Dim curClient As clsNetServerConnection = Nothing
         Dim curStream As NetworkStream = client.GetStream
         Dim inString As Byte() = receiveData(curStream, 15000)
         If inString IsNot Nothing AndAlso ASCII.GetString(inString).ToLower.Contains("ping:") Then  'confirm ping

@@ -88,10 +88,11 @@ Public Module modStringManipulation
 
 	Public Function readRtfToString(ByVal path As String) As String
 		Try
-			Dim rtb As New RichTextBox
-			Dim rawData As String = IO.File.ReadAllText(path)
-			rtb.Rtf = rawData
-			Return rtb.Text
+			Using rtb As New RichTextBox
+				Dim rawData As String = IO.File.ReadAllText(path)
+				rtb.Rtf = rawData
+				Return rtb.Text
+			End Using
 		Catch
 			Return "Error reading rtf file."
 		End Try

@@ -25,7 +25,8 @@ Public Class Data
     End Function
 
     Public Shared Function compareBytes(ByVal bytesA As Byte(), ByVal bytesB As Byte(), ByVal length As Integer)
-        ' Only compares the first length bytes.
+        ' Only compares the first length bytes; arrays shorter than that are equal only when wholly equal.
+        If bytesA Is Nothing OrElse bytesB Is Nothing OrElse bytesA.Length < length OrElse bytesB.Length < length Then Return compareBytes(bytesA, bytesB)
         ReDim Preserve bytesA(length - 1)
         ReDim Preserve bytesB(length - 1)
 
@@ -58,6 +59,7 @@ Public Class Data
 
     Public Shared Function BeginsWithBytes(ByVal beginsWith As Byte(), ByVal item As Byte()) As Boolean
         'Sept 20 
+        If item Is Nothing OrElse item.Length < beginsWith.Length Then Return False
         ReDim Preserve item(beginsWith.Length - 1)
         Return compareBytes(beginsWith, item)
     End Function

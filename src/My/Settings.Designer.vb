@@ -21,7 +21,7 @@ Namespace My
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
     Private Shared Sub AutoSaveSettings(ByVal sender As Global.System.Object, ByVal e As Global.System.EventArgs)
         If My.Application.SaveMySettingsOnExit Then
-            GetSettings().Save()
+            My.Settings.Save()
         End If
     End Sub
 #End If
@@ -46,10 +46,12 @@ Namespace My
     End Class
 End Namespace
 
-<Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
- Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
-Friend Module SettingsModule
-    Friend Function GetSettings() As Global.CoreClasses.My.MySettings
-        Return Global.CoreClasses.My.MySettings.Default
-    End Function
-End Module
+Namespace My
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+        Friend Function Settings() As Global.CoreClasses.My.MySettings
+            Return Global.CoreClasses.My.MySettings.Default
+        End Function
+    End Module
+End Namespace

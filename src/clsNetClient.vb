@@ -67,13 +67,11 @@ Public Class clsNetClient
 
             Dim recvData As Byte() = receiveData(stream, 15000)
             If recvData IsNot Nothing AndAlso ASCII.GetString(recvData).ToLower.Contains(pongReturnString.ToLower) Then
-                Dim t() As String
-                t = ASCII.GetString(recvData).Split(";")
                 data = ASCII.GetBytes(ip)
                 sendData(data, timeOut, stream)
-                Dim invalidUsernameString As String = loginDelimiter & password
-                Dim invalidProtocolString As String = loginDelimiter & protocol
-                sendText("Ping://" & username & invalidUsernameString & invalidProtocolString, timeOut)
+                Dim passwordField As String = loginDelimiter & password
+                Dim protocolField As String = loginDelimiter & protocol
+                sendText("Ping://" & username & passwordField & protocolField, timeOut)
                 startStreamWatcher()
             End If
         End If

@@ -13,7 +13,7 @@ Public Class clsNetServer
 
     'Private variables
     Private g_bStopped As Boolean = False
-    Private g_bUsername As String
+    Private g_Username As String
     Private g_bDisposed As Boolean = False
     Private g_ServerThread As Thread = Nothing
     Private g_bFullyLoaded As Boolean = False
@@ -29,7 +29,7 @@ Public Class clsNetServer
 
     'variables to control the flow of the program
 
-    Dim LastReceived As String
+    Dim g_ServerString As String
 
     Public Event ServerFound(ByVal address As String)
     Public Event ClientConnected(ByVal client As clsNetServerConnection)
@@ -67,7 +67,7 @@ Public Class clsNetServer
     Public Sub hostServer(ByVal username As String, ByVal ServerString As String)
         server = New TcpListener(IPAddress.Any, serverPort)
         server.Start()
-        LastReceived = ServerString
+        g_ServerString = ServerString
         g_ServerThread = New Thread(New ParameterizedThreadStart(AddressOf addConnections))
         g_ServerThread.Name = "Gathering incoming connections"
         g_ServerThread.IsBackground = True
@@ -75,7 +75,7 @@ Public Class clsNetServer
     End Sub
 
     Private Sub addConnections(ByVal data As Object)
-        g_bUsername = CType(data, String)
+        g_Username = CType(data, String)
         g_bFullyLoaded = True
         While Not (g_bStopped Or g_bDisposed)
             Try
@@ -115,15 +115,14 @@ Public Class clsNetServer
         Dim curStream As NetworkStream = client.GetStream
         Dim inString As Byte() = receiveData(curStream, 15000)
         If inString IsNot Nothing AndAlso ASCII.GetString(inString).ToLower.Contains("ping:") Then  'confirm ping
-            inString = {}
-            inString = ASCII.GetBytes("pong:" & g_bUsername)
+            inString = ASCII.GetBytes("pong:" & g_Username)
             sendData(inString, 20000, curStream)
 
             inString = receiveData(curStream, 15000)
             If inString IsNot Nothing Then
                 Dim sendString As String = ASCII.GetString(inString)
 
-                If sendString <> LastReceived And Not sendString.Contains("Verify:") Then
+                If sendString <> g_ServerString And Not sendString.Contains("Verify:") Then
                     curClient = New clsNetServerConnection(client, NoDelay, 16384, 16384)
                     curClient.ip = client.Client.RemoteEndPoint
                     AddHandler curClient.DataArrival, AddressOf SendReceive
@@ -133,7 +132,7 @@ Public Class clsNetServer
                     RaiseEvent ClientConnected(curClient)
                     curClient.start()
                 Else
-                    inString = ASCII.GetBytes(LastReceived)
+                    inString = ASCII.GetBytes(g_ServerString)
                     sendData(inString, 20000, curStream)
                 End If
             End If

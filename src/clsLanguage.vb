@@ -158,9 +158,7 @@ Public Class clsLanguage
         ' translates the visible part of the displayed form into a different language.
         ' will translate objects that are not visible, we rely on Microsoft's !Form.XXX to declare visible or not.
 
-        Dim myControl As New Control
-
-        myControl = formToTranslate
+        Dim myControl As Control = formToTranslate
 
         Dim tipText As String
         For Each myControl In formToTranslate.Controls
@@ -366,12 +364,11 @@ Public Class clsLanguage
         'Determine if a string is right to left
         Dim intLength As Integer
         Dim intLoop As Integer
-        Dim longChar As Integer
         Dim ThisChar As Integer
         Dim abytText() As Byte
-        Dim lngReturn As Boolean
+        Dim blnReturn As Boolean
 
-        lngReturn = False
+        blnReturn = False
         intLength = Len(strText)
         If intLength Then
             abytText = Text.Encoding.Unicode.GetBytes(strText)
@@ -379,42 +376,41 @@ Public Class clsLanguage
                 ' Rejoins UTF-16 little-endian bytes into one code unit, e.g. bytes &H27, &H6 give
                 ' &H627. Characters outside the Basic Multilingual Plane arrive as two surrogate
                 ' units, and neither falls in the ranges below.
-                longChar = abytText(intLoop) + (abytText(intLoop + 1) * 256)
+                ThisChar = abytText(intLoop) + (abytText(intLoop + 1) * 256)
                 '(see http://www.unicode.org/charts/)
-                ThisChar = longChar
 
                 If ThisChar >= &H590 AndAlso ThisChar <= &H5FF Then
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
 
                 ElseIf ThisChar >= &H600 AndAlso ThisChar <= &H6FF Then
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
 
                 ElseIf ThisChar >= &H700 AndAlso ThisChar <= &H74F Then
                     'Syriac
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
                 ElseIf ThisChar >= &H7C0 AndAlso ThisChar <= &H7FF Then
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
 
                 ElseIf ThisChar >= &H780 AndAlso ThisChar <= &H7BF Then
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
                 ElseIf ThisChar >= &H2D30 AndAlso ThisChar <= &H2D7F Then
                     ' &H2D30 - &H2D7F          Tifinagh
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
 
                 ElseIf ThisChar >= &H750 AndAlso ThisChar <= &H77F Then
-                    lngReturn = True
+                    blnReturn = True
                     Exit For
                 End If
 
             Next
         End If
-        Return lngReturn
+        Return blnReturn
     End Function
     Public Sub fixRTL(ByVal theControl As Control)
         Try

@@ -21,37 +21,36 @@ Module QuizHelpers
         Const lStopAt As Integer = 0
         Dim lOut As Long
         Dim lCount As Long
-        Dim NextS As String
+        Dim sFileText As String
         Dim bDone As Boolean
         If System.IO.File.Exists(sSource) Then
-            Dim sPath As String = sSource
             Dim s As String = String.Empty
-            NextS = ReadFileText(sPath, s) 'file text is in FULL, file is done
+            sFileText = ReadFileText(sSource, s) 'file text is in FULL, file is done
 
-            Dim curndx As Long = CLng(ExtractBetween(NextS, StringTable.de(9488518), StringTable.de(9488615), lFirstTag, lStopAt))
-            lCount = CLng(ExtractBetween(NextS, StringTable.de(9488578), StringTable.de(9488596), lFirstTag, lStopAt))
+            Dim curndx As Long = CLng(ExtractBetween(sFileText, StringTable.de(9488518), StringTable.de(9488615), lFirstTag, lStopAt))
+            lCount = CLng(ExtractBetween(sFileText, StringTable.de(9488578), StringTable.de(9488596), lFirstTag, lStopAt))
             Do Until bDone
                 ' lOut receives the 1-based position of the next opening tag found from lLastTag,
                 ' or -1 when there is none. The loop ends once that position is not past lLastTag.
-                ExtractBetween(NextS, StringTable.de(9488160), StringTable.de(9488177), lOut, lLastTag)
+                ExtractBetween(sFileText, StringTable.de(9488160), StringTable.de(9488177), lOut, lLastTag)
                 ' An entry is added before the check, so the pass that ends the loop also adds a
                 ' blank entry whose _text stays Nothing. LookupAnswer skips such entries.
                 Q.Add(New CoreClasses.question)
 
                 If lOut > lLastTag Then
                     lLastTag = lOut
-                    Q(lNdx)._text = ExtractBetween(NextS, StringTable.de(9488160), StringTable.de(9488177), lLastTag, lLastTag + lStopAt)
-                    Q(lNdx).answer = ExtractBetween(NextS, "<ans>", "</ans>", lLastTag, lLastTag + lStopAt)
-                    Q(lNdx).timesRight = CShort(ExtractBetween(NextS, "<tr>", "</tr>", lLastTag, lLastTag + lStopAt))
-                    Q(lNdx).timesWrong = ExtractBetween(NextS, "<tw>", "</tw>", lLastTag, lLastTag + lStopAt)
+                    Q(lNdx)._text = ExtractBetween(sFileText, StringTable.de(9488160), StringTable.de(9488177), lLastTag, lLastTag + lStopAt)
+                    Q(lNdx).answer = ExtractBetween(sFileText, "<ans>", "</ans>", lLastTag, lLastTag + lStopAt)
+                    Q(lNdx).timesRight = CShort(ExtractBetween(sFileText, "<tr>", "</tr>", lLastTag, lLastTag + lStopAt))
+                    Q(lNdx).timesWrong = ExtractBetween(sFileText, "<tw>", "</tw>", lLastTag, lLastTag + lStopAt)
                     lOut = lLastTag
                     Dim ipDis As Long
-                    Dim ip As Long = InStr(CInt(lLastTag), NextS, StringTable.de(9488160))
-                    ipDis = InStr(CInt(lLastTag), NextS, "<d>")
+                    Dim ip As Long = InStr(CInt(lLastTag), sFileText, StringTable.de(9488160))
+                    ipDis = InStr(CInt(lLastTag), sFileText, "<d>")
                     ' With no "<d>" left, InStr gives 0, which is below any found ip. The "<d>"
                     ' prefix is then all that is stored, and the next line clears it.
                     If ipDis < ip Then
-                        Q(lNdx).distractors = "<d>" & ExtractBetween(NextS, "<d>", StringTable.de(9488307), lLastTag, lLastTag + lStopAt)
+                        Q(lNdx).distractors = "<d>" & ExtractBetween(sFileText, "<d>", StringTable.de(9488307), lLastTag, lLastTag + lStopAt)
                         If Q(lNdx).distractors = "<d>" Then Q(lNdx).distractors = String.Empty
                     End If
 
@@ -176,34 +175,33 @@ Module QuizHelpers
     End Function
 
     Public Function TranslateText(ByVal sText As String, ByRef Qs As List(Of CoreClasses.question)) As String
-        Dim A As String
-        Dim Q() As String
-        Dim B As String = String.Empty
-        Dim s2 As String = sText
+        Dim translation As String
+        Dim words() As String
+        Dim result As String = String.Empty
         Dim ndx As Long
-        Dim c As String
+        Dim word As String
 
         ' Splitting on single spaces keeps runs of spaces as empty items, and the join below
         ' restores them. Only leading and trailing spaces are lost.
-        Q = s2.Split(" "c)
-        A = String.Empty
+        words = sText.Split(" "c)
+        translation = String.Empty
 
-        For ndx = 0 To Q.Length - 1
+        For ndx = 0 To words.Length - 1
             ' A whole-word match is tried first. The word is then split into letter and
             ' punctuation segments that are looked up one by one.
-            A = LookupAnswer(Q(ndx))
-            If A = StringTable.de(9488054) Then
-                A = TranslatePhrase(Q(ndx))
+            translation = LookupAnswer(words(ndx))
+            If translation = StringTable.de(9488054) Then
+                translation = TranslatePhrase(words(ndx))
             End If
-            If A <> StringTable.de(9488054) Then Q(ndx) = A
+            If translation <> StringTable.de(9488054) Then words(ndx) = translation
         Next
 
-        For Each c In Q
-            B &= c & " "
+        For Each word In words
+            result &= word & " "
         Next
-        B = B.Trim()      'Trim because we added one too many characters.
-        B = CapitalizeFirst(B)
-        Return B
+        result = result.Trim()      'Trim because we added one too many characters.
+        result = CapitalizeFirst(result)
+        Return result
     End Function
 
     Public Function CapitalizeFirst(ByRef s As String) As String
@@ -214,36 +212,36 @@ Module QuizHelpers
     ''' Runs of letters and runs of non-letters become separate items. Joining the items gives back
     ''' the input, e.g. "can't!" gives "can", "'", "t", "!".
     ''' </summary>
-    Private Function SplitSegments(ByVal ss As String) As List(Of String)
-        Dim s As New List(Of String)   'output list
-        Dim sTo As String = String.Empty
+    Private Function SplitSegments(ByVal word As String) As List(Of String)
+        Dim segments As New List(Of String)   'output list
+        Dim segment As String = String.Empty
         Dim ndx As Long = 0
-        For ndx = 0 To ss.Length - 1
-            If Char.IsLetter(ss.Chars(ndx)) Then  'letter
-                sTo &= ss.Chars(ndx)
+        For ndx = 0 To word.Length - 1
+            If Char.IsLetter(word.Chars(ndx)) Then  'letter
+                segment &= word.Chars(ndx)
             Else
-                If sTo <> String.Empty Then
-                    s.Add(sTo)
-                    sTo = String.Empty
+                If segment <> String.Empty Then
+                    segments.Add(segment)
+                    segment = String.Empty
                 End If
                 Do
-                    sTo &= ss.Chars(ndx)    'punctuation
-                    If ndx < ss.Length - 1 Then
+                    segment &= word.Chars(ndx)    'punctuation
+                    If ndx < word.Length - 1 Then
                         ndx += 1
                     Else
                         ndx += 1
                         Exit Do
                     End If
 
-                Loop Until Char.IsLetter(ss.Chars(ndx)) Or ndx >= ss.Length - 1
-                s.Add(sTo)
+                Loop Until Char.IsLetter(word.Chars(ndx)) Or ndx >= word.Length - 1
+                segments.Add(segment)
                 ndx -= 1
-                sTo = String.Empty
+                segment = String.Empty
             End If
         Next
-        If sTo <> String.Empty Then s.Add(sTo)
+        If segment <> String.Empty Then segments.Add(segment)
 
-        Return s
+        Return segments
     End Function
 
     Public Function TranslatePhrase(ByVal sQuestion As String) As String
@@ -252,23 +250,23 @@ Module QuizHelpers
 
         sQuestion = sQuestion.Replace(StringTable.de(9488062), String.Empty)
 
-        Dim s3 As String = String.Empty
+        Dim result As String = String.Empty
 
-        Dim l As List(Of String)
-        Dim A As String = String.Empty
+        Dim segments As List(Of String)
+        Dim translation As String = String.Empty
 
-        l = SplitSegments(sQuestion)
+        segments = SplitSegments(sQuestion)
 
-        For Each s1 As String In l
-            A = LookupAnswer(s1)
-            If A <> StringTable.de(9488054) Then
-                s3 &= A
+        For Each segment As String In segments
+            translation = LookupAnswer(segment)
+            If translation <> StringTable.de(9488054) Then
+                result &= translation
             Else
-                s3 &= s1
+                result &= segment
             End If
         Next
 
-        Return s3
+        Return result
     End Function
 
     ''' <summary>
@@ -295,7 +293,7 @@ Module QuizHelpers
         Return s
     End Function
 
-    Public Function ContainsArabic(ByVal s As String) As Boolean
+    Public Function ContainsRightToLeft(ByVal s As String) As Boolean
         Dim i As Integer
 
         If Len(s) = 0 Then Return False 'dont bother
@@ -309,27 +307,27 @@ Module QuizHelpers
 
             Select Case jTwoBytes
                 Case &H590 To &H5FF         ' Hebrew	0590–05FF
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
                 Case &H600 To &H6FF         'Arabic	0600–06FF
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
                 Case &H700 To &H74F          'Syriac	0700–074F
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
                 Case &H7C0 To &H7FF             'NKo	07C0–07FF
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
                 Case &H780 To &H7BF         'Thaana	0780–07BF
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
                 ' Tifinagh block.
                 Case &H2D30 To &H2D7F
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
                 ' Arabic Supplement block.
                 Case &H750 To &H77F
-                    ContainsArabic = True
+                    ContainsRightToLeft = True
                     Exit Function
             End Select
         Next
@@ -338,7 +336,7 @@ Module QuizHelpers
     Public Sub SetTextDirection(ByVal ctl As Control)
         ' make it readable
         Try
-            If ContainsArabic(ctl.Text) = True Then
+            If ContainsRightToLeft(ctl.Text) = True Then
                 ctl.RightToLeft = RightToLeft.Yes
             Else
                 ' Resets the direction, so a control that was right-to-left goes back to
@@ -381,33 +379,33 @@ Module QuizHelpers
     ''' Callers pass the word upper-cased, and the result keeps that case so it can be compared with
     ''' an upper-cased _text.
     ''' </summary>
-    Public Function GetWordVariant(ByVal ss As String) As String
-        Dim a As String = ss.ToLower
-        Dim s3 As String
+    Public Function GetWordVariant(ByVal word As String) As String
+        Dim lowerWord As String = word.ToLower
+        Dim wordVariant As String
 
-        If a = "ah" Then
-            s3 = "a"
-        ElseIf a = "uh" Then
-            s3 = "u"
-        ElseIf a = "oo" Then
-            s3 = StringTable.de(9487696)
-        ElseIf a = "aw" Then
-            s3 = "ے"
-        ElseIf a = "ee" Then
-            s3 = StringTable.de(9487745)
-        ElseIf a.EndsWith("en") AndAlso a.Length >= 4 AndAlso "aeuio".IndexOf(a.Substring(a.Length - 4, 1)) < 0 Then
-            s3 = ss.Substring(0, ss.Length - 3) & StringTable.de(9487867)
-        ElseIf a.EndsWith("ed") Then
+        If lowerWord = "ah" Then
+            wordVariant = "a"
+        ElseIf lowerWord = "uh" Then
+            wordVariant = "u"
+        ElseIf lowerWord = "oo" Then
+            wordVariant = StringTable.de(9487696)
+        ElseIf lowerWord = "aw" Then
+            wordVariant = "ے"
+        ElseIf lowerWord = "ee" Then
+            wordVariant = StringTable.de(9487745)
+        ElseIf lowerWord.EndsWith("en") AndAlso lowerWord.Length >= 4 AndAlso "aeuio".IndexOf(lowerWord.Substring(lowerWord.Length - 4, 1)) < 0 Then
+            wordVariant = word.Substring(0, word.Length - 3) & StringTable.de(9487867)
+        ElseIf lowerWord.EndsWith("ed") Then
             ' Drops only the final "d", e.g. "played" gives "playe".
-            s3 = ss.Substring(0, ss.Length - 1)
+            wordVariant = word.Substring(0, word.Length - 1)
         Else
-            s3 = ss
+            wordVariant = word
         End If
 
         'For Lookups we will use all lowercase, but we want to preserve case
-        If ss = a Then Return s3.ToLower
-        If ss = ss.ToUpper Then Return s3.ToUpper
-        Return s3
+        If word = lowerWord Then Return wordVariant.ToLower
+        If word = word.ToUpper Then Return wordVariant.ToUpper
+        Return wordVariant
     End Function
 
 End Module

@@ -57,14 +57,13 @@ Public Module modStringManipulation
 
 	Public Function SaveTextToFile(ByVal strData As String, ByVal FullPath As String, Optional ByVal ErrInfo As String = "") As Boolean
 		Dim bAns As Boolean = False
-		Dim objReader As System.IO.StreamWriter
+		Dim objWriter As System.IO.StreamWriter
 		Try
-			objReader = New System.IO.StreamWriter(FullPath, False, System.Text.Encoding.GetEncoding("utf-8"))
-			objReader.Write(strData)
-			objReader.Close()
+			objWriter = New System.IO.StreamWriter(FullPath, False, System.Text.Encoding.GetEncoding("utf-8"))
+			objWriter.Write(strData)
+			objWriter.Close()
 			bAns = True
-		Catch Ex As Exception
-			Dim err As String = Ex.Message
+		Catch
 		End Try
 		Return bAns
 	End Function

@@ -201,8 +201,8 @@ Public Class stxUpdater
     End Function
 
     Private Sub WbProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs)
-        Dim d As Double = Double.Parse(e.BytesReceived.ToString())
-        Dim total As Double = Double.Parse(e.TotalBytesToReceive.ToString())
+        Dim d As Double = e.BytesReceived
+        Dim total As Double = e.TotalBytesToReceive
         Dim percent As Double = d / total * 100
 
         WbProgressDelegate.Invoke("Downloading " + Math.Truncate(percent).ToString + "%", percent / 100)

@@ -280,13 +280,13 @@ Public Class MySQL_DB
 		Dim ds As New DataSet
 		Dim dataAdapter As New MySqlDataAdapter("SELECT max(" + column + ") FROM " + table, Connection)
 		dataAdapter.Fill(ds, "tbl")
-		Dim intMaxRank As String = ds.Tables("tbl").Rows(0)(0).ToString
-		If intMaxRank = String.Empty Then
-			intMaxRank = 1
+		Dim maxRank As String = ds.Tables("tbl").Rows(0)(0).ToString
+		If maxRank = String.Empty Then
+			maxRank = 1
 		Else
-			intMaxRank = Int(intMaxRank) + 1
+			maxRank = Int(maxRank) + 1
 		End If
-		Return Int(intMaxRank)
+		Return Int(maxRank)
 	End Function
 #End Region
 End Class

@@ -263,38 +263,38 @@ Public Class clsLanguage
     ''' Splits a token into runs of letters and runs of non-letters, so each run can be looked up
     ''' alone. "Save-as" gives "Save", "-", "as".
     ''' </summary>
-    Private Function partialAndFullWordList(ByVal g As String) As List(Of String)
+    Private Function partialAndFullWordList(ByVal wordToSplit As String) As List(Of String)
 
         Dim foundSomething As Boolean
         Dim particalString As String
-        Dim actualTranslation As List(Of String)
+        Dim wordList As List(Of String)
         Dim iii As Long
 
-        actualTranslation = New List(Of String)
+        wordList = New List(Of String)
         particalString = String.Empty
 
-        For iii = 0 To g.Length - 1
-            If Char.IsLetter(g.Chars(iii)) = True Then
-                particalString = particalString & g.Chars(iii)
+        For iii = 0 To wordToSplit.Length - 1
+            If Char.IsLetter(wordToSplit.Chars(iii)) = True Then
+                particalString = particalString & wordToSplit.Chars(iii)
             Else
                 ' save away found word.
                 If particalString <> String.Empty Then
-                    actualTranslation.Add(particalString)
+                    wordList.Add(particalString)
                     particalString = String.Empty
                 End If
                 foundSomething = False
                 ' figure out what it is - see if another letter follows it.
                 While (Not foundSomething)
-                    particalString = particalString & g.Chars(iii)
-                    If (iii < g.Length - 1) Then
+                    particalString = particalString & wordToSplit.Chars(iii)
+                    If (iii < wordToSplit.Length - 1) Then
                         iii = iii + 1
                     Else
                         iii = iii + 1
                         Exit While
                     End If
-                    foundSomething = Char.IsLetter(g.Chars(iii)) Or (iii >= g.Length - 1)
+                    foundSomething = Char.IsLetter(wordToSplit.Chars(iii)) Or (iii >= wordToSplit.Length - 1)
                 End While
-                actualTranslation.Add(particalString)
+                wordList.Add(particalString)
                 ' The inner loop stops with iii on the next letter. Stepping back one lets the For
                 ' increment land on that letter instead of skipping it.
                 iii = iii - 1
@@ -302,9 +302,9 @@ Public Class clsLanguage
             End If
         Next
         If particalString <> String.Empty Then
-            actualTranslation.Add(particalString)
+            wordList.Add(particalString)
         End If
-        Return actualTranslation
+        Return wordList
     End Function
 
     Public Function findPartialWordTranslation(ByVal stringsToTranslate As String) As String

@@ -201,9 +201,9 @@ Public Class stxUpdater
     End Function
 
     Private Sub WbProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs)
-        Dim d As Double = e.BytesReceived
+        Dim received As Double = e.BytesReceived
         Dim total As Double = e.TotalBytesToReceive
-        Dim percent As Double = d / total * 100
+        Dim percent As Double = received / total * 100
 
         WbProgressDelegate.Invoke("Downloading " + Math.Truncate(percent).ToString + "%", percent / 100)
     End Sub

@@ -45,14 +45,14 @@ Public Class Data
             Return compareBytes(Haystack, needle)
         End If
 
-        Dim compareBytes2 As Byte()
+        Dim haystackEnd As Byte()
 
-        ReDim compareBytes2(needle.GetUpperBound(0))
+        ReDim haystackEnd(needle.GetUpperBound(0))
 
-        Array.Copy(Haystack, Haystack.Length - needle.Length, compareBytes2, 0, needle.Length)
+        Array.Copy(Haystack, Haystack.Length - needle.Length, haystackEnd, 0, needle.Length)
 
 
-        Return compareBytes(compareBytes2, needle)
+        Return compareBytes(haystackEnd, needle)
 
     End Function
 
